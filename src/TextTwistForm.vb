@@ -466,7 +466,7 @@ Public Class TextTwistForm
         'buttons disablen
         lastwordBttn.Enabled = False
         clearBttn.Enabled = False
-        lastwordBttn.Enabled = False
+        enterBttn.Enabled = False
 
         'timer starten
         tmr.Start()
