@@ -20,20 +20,21 @@ Public Class TextTwistModel
 
         Try
 
-            Dim sr As New System.IO.StreamReader(bestandsnaam)
+            Using sr As New System.IO.StreamReader(bestandsnaam)
 
-            Dim woord = sr.ReadLine()
+                Dim woord = sr.ReadLine()
 
-            While woord IsNot Nothing
+                While woord IsNot Nothing
 
-                If woord.Length >= 3 AndAlso woord.Length <= 6 Then
-                    ' Words are stored in upper case. Lookups must therefore pass upper-case text.
-                    woordenlijst(woord.Length).Add(woord.ToUpper)
-                End If
+                    If woord.Length >= 3 AndAlso woord.Length <= 6 Then
+                        ' Words are stored in upper case. Lookups must therefore pass upper-case text.
+                        woordenlijst(woord.Length).Add(woord.ToUpper)
+                    End If
 
-                woord = sr.ReadLine()
+                    woord = sr.ReadLine()
 
-            End While
+                End While
+            End Using
 
 
         Catch ex As Exception
