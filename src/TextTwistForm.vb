@@ -80,8 +80,8 @@ Public Class TextTwistForm
         resultatenveld.BackColor = Color.White
         resultatenveld.Location = New Point(40, 40)
         resultatenveld.Size = New Size(100, 400)
-        ' A disabled box lets the player read the found words but not edit them.
-        resultatenveld.Enabled = False
+        ' A read-only box lets the player read and scroll the found words but not edit them.
+        resultatenveld.ReadOnly = True
         Me.Controls.Add(resultatenveld)
 
         twistBttn.Text = "Twist"
