@@ -303,10 +303,10 @@ Public Class TextTwistForm
     'Eventhandler bij klik op bronlabel
     Private Sub bronlabel_click(ByVal sender As Object, ByVal e As EventArgs)
 
-        Dim dlabel As Label = CType(sender, Label)
+        Dim blabel As Label = CType(sender, Label)
         Dim index As Integer = 0
 
-        While index < 5 AndAlso dlabel IsNot bronlabeltabel(index)
+        While index < 5 AndAlso blabel IsNot bronlabeltabel(index)
             index += 1
         End While
 
